@@ -91,9 +91,9 @@ Module modBtn
 
         For btAct = 0 To 2 Step 1
             ' Only the first three addresses from GetIPJob are used, and fewer entries raise an
-            ' index error that lands at L1. Adding 0 to 2 to SUB_CPU_1 works only while the three
+            ' index error that lands at L1. Adding 0 to 2 to SUB_CPU1 works only while the three
             ' sub-CPU members are consecutive in E_NET_INDEX.
-            SetNetworkInformation(btAct + E_NET_INDEX.SUB_CPU_1, strIP(btAct), 50004)
+            SetNetworkInformation(btAct + E_NET_INDEX.SUB_CPU1, strIP(btAct), 50004)
         Next
 
         '' Step 1-7: Entering Boot mode.
@@ -143,7 +143,7 @@ Module modBtn
         '' Step 1-11: Update SUB_CPU_1, SUB_CPU_2, SUB_CPU_3
 
         For btAct = 0 To 2 Step 1
-            bOK = Update_CPU(E_NET_INDEX.SUB_CPU_1 + btAct)
+            bOK = Update_CPU(E_NET_INDEX.SUB_CPU1 + btAct)
             If bOK = False Then
                 nErrNo = 141
                 GoTo L1
