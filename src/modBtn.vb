@@ -111,13 +111,15 @@ Module modBtn
 
         ' BootEntryJob closed the main CPU link, so all four targets are connected again after the
         ' wait. MAIN_CPU plus 0 to 3 works only while the enum lists the main CPU directly
-        ' followed by the three sub-CPUs. A failed connection here restores the buttons but does
-        ' not jump to L1.
+        ' followed by the three sub-CPUs. A failed connection here restores the buttons and
+        ' jumps to L1.
         For btAct = 0 To 3 Step 1
             bOK = ConnectTarget(btAct + E_NET_INDEX.MAIN_CPU)
             If bOK = False Then
                 ControlVisibleBtn(True, True)
                 ControlVisibleProgressBar(False)
+                nErrNo = 140
+                GoTo L1
             End If
         Next
 

@@ -54,8 +54,8 @@ Module modDefine
     '------------------------------------------------------------------------------
     Public Const MSG_GUI_VERSION As Integer = 0
     ''' <summary>
-    ''' SubMsg selects its text by these ids. An id without a Case there, such as
-    ''' MSG_ERR_COMMUNICATION, shows a box with empty text.
+    ''' SubMsg selects its text by these ids. An id without a Case there shows a box with empty
+    ''' text.
     ''' </summary>
     Public Const MSG_COMPLETE As Integer = 1
 

@@ -37,6 +37,9 @@ Module modMsg
                 str_dlg_title += vbCrLf & "Or please confirm whether IP address of PB-01 accords with IP address which you input."
                 str_dlg_title += vbCrLf & "Or after rebooting PB-01, please update it again."
                 style = MsgBoxStyle.OkOnly Or MsgBoxStyle.Critical
+            Case modDefine.MSG_ERR_COMMUNICATION      'Update Form
+                str_dlg_title = "Communication with PB-01 failed. After rebooting PB-01, please update it again."
+                style = MsgBoxStyle.OkOnly Or MsgBoxStyle.Critical
             Case modDefine.MSG_ERR_UPDATE      'Update Form
                 str_dlg_title = "An error occurred during update. After rebooting PB-01, please update it again."
                 style = MsgBoxStyle.OkOnly Or MsgBoxStyle.Critical
