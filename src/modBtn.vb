@@ -4,8 +4,8 @@ Module modBtn
     ''' <summary>
     ''' Runs the whole update: validate the address, connect to the main CPU, read the sub-CPU
     ''' addresses and enter boot mode. It then writes the main CPU, FPGA and three sub-CPUs and
-    ''' reboots all four. Every failure ends at L1, which makes the text boxes editable again and
-    ''' shows message nErrNo.
+    ''' reboots all four. Every failure ends at L1, which closes the links still open, makes the text
+    ''' boxes editable again and shows message nErrNo.
     ''' </summary>
     Sub Btn_Update_Job()
         Dim nErrNo As Integer       '' Error Message Number
@@ -63,7 +63,7 @@ Module modBtn
 
         bOK = CheckTarget(E_NET_INDEX.MAIN_CPU)
         If bOK = False Then
-            ' The link is closed here because L1 does not disconnect.
+            ' The link is closed here, so L1 finds it no longer open.
             DisconnectTarget(E_NET_INDEX.MAIN_CPU)
             nErrNo = 140
             GoTo L1
@@ -187,6 +187,12 @@ Module modBtn
         ' SubMsg(1).
         Exit Sub
 L1:
+        '' -- Close the links still open.
+
+        For btAct = 0 To 3 Step 1
+            If IsConnect(E_NET_INDEX.MAIN_CPU + btAct) = True Then DisconnectTarget(E_NET_INDEX.MAIN_CPU + btAct)
+        Next
+
         '' -- Controlling of Enabling Textbox button.
 
         modTextBox.ControlReadOnlyTextBox(False)

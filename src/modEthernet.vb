@@ -84,9 +84,12 @@ Module modEthernet
             End With
         End While
 
+        objPing.Dispose()
         Return True
 
 exitP:
+        objPing.Dispose()
+        tNetworkInfo(eIndex).objTcpClient.Close()
         Return False
 
     End Function
@@ -165,22 +168,28 @@ exitP:
 
                         Select Case (state)
                             Case 0      'Read Length
-                                opRet = .Read(pRcvData, 0, GET_RCV_SIZE)
-                                If (opRet = GET_RCV_SIZE) Then
+                                opRet = .Read(pRcvData, recvSize, GET_RCV_SIZE - recvSize)
+                                If (opRet = 0) Then GoTo exitP
+                                recvSize = recvSize + opRet
+                                If (recvSize = GET_RCV_SIZE) Then
                                     ' Example: header 00 00 01 04 gives 0x0104 = 260 bytes to
                                     ' follow, so pRcvSize is 264.
                                     funcCode = pRcvData(2) * &H100 + pRcvData(3)       'MSB First
+                                    recvSize = 0
                                     state = 1
                                 End If
                             Case 1
                                 ' Loops until the full length has arrived, because a stream Read
-                                ' can return fewer bytes than requested.
+                                ' can return fewer bytes than requested. A Read of 0 bytes means
+                                ' the peer closed the link.
                                 opRet = .Read(pRcvData, GET_RCV_SIZE + recvSize, funcCode - recvSize)
 
                                 recvSize = recvSize + opRet
                                 If (recvSize = funcCode) Then
                                     pRcvSize = GET_RCV_SIZE + funcCode
                                     GoTo Exit_loop
+                                ElseIf (opRet = 0) Then
+                                    GoTo exitP
                                 End If
                         End Select
                     End While

@@ -1,3 +1,5 @@
+Imports System.Net
+Imports System.Net.Sockets
 Imports BoardStandIn
 Imports PB_01_Updater_for_User
 Imports Xunit
@@ -51,6 +53,46 @@ Public Class WriteJobTests
             If units.Length > 0 Then Assert.Equal(CByte(&HFF), units(0).Flash(&H20000))
         Finally
             Array.ForEach(units, Sub(unit) unit.Stop())
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The job's first reply (step 1-3) is read whole however TCP splits it, and a board that drops
+    ''' the link before the whole reply has come fails the step instead of hanging the job. pieces:
+    ''' the sizes in which the reply's first bytes arrive before the board closes the link.
+    ''' </summary>
+    <Theory>
+    <InlineData("2 21", True)>
+    <InlineData("2", False)>
+    <InlineData("4 5", False)>
+    Sub RepliesAreReadWholeOrFailWhenTheLinkCloses(ByVal pieces As String, ByVal expected As Boolean)
+        Dim reply() As Byte = New Byte() {1, 0, 0, 19, 5, 7, &H41}.Concat(Text.Encoding.ASCII.GetBytes("BOOTLOADER PB100")).ToArray()
+        Dim listener As New TcpListener(IPAddress.Parse("127.0.0.20"), 50003)
+        listener.Start()
+        Task.Run(
+            Sub()
+                Using client As TcpClient = listener.AcceptTcpClient(), stream As NetworkStream = client.GetStream()
+                    stream.Read(New Byte(6) {}, 0, 7)
+                    Dim sent As Integer = 0
+                    For Each piece As Integer In pieces.Split(" "c).Select(AddressOf Integer.Parse)
+                        stream.Write(reply, sent, piece)
+                        sent += piece
+                        Threading.Thread.Sleep(300)
+                    Next
+                End Using
+            End Sub)
+        Try
+            WithMainForm(
+                Sub(form)
+                    SetNetworkInformation(E_NET_INDEX.MAIN_CPU, "127.0.0.20", 50003)
+                    Assert.True(ConnectTarget(E_NET_INDEX.MAIN_CPU))
+                    Dim check As Task(Of Boolean) = Task.Run(Function() CheckTarget(E_NET_INDEX.MAIN_CPU))
+                    Assert.True(check.Wait(5000))
+                    Assert.Equal(expected, check.Result)
+                    DisconnectTarget(E_NET_INDEX.MAIN_CPU)
+                End Sub)
+        Finally
+            listener.Stop()
         End Try
     End Sub
 
