@@ -54,6 +54,7 @@ Module modEthernet
         Dim Addr As IPAddress = tNetworkInfo(eIndex).localIPAddress
         Dim PortNo As Integer = tNetworkInfo(eIndex).destPortNo
 
+        If tNetworkInfo(eIndex).objTcpClient IsNot Nothing Then tNetworkInfo(eIndex).objTcpClient.Close()
         tNetworkInfo(eIndex).objTcpClient = New TcpClient
 
         While (1)
