@@ -9,8 +9,8 @@ Module modCommand
     '---------------------------------------
     '**      User Defined Constant
     '---------------------------------------
-    Const CMD_ACK As Byte = &H41S
-    Const CMD_NAK As Byte = &H4ES
+    Const CMD_ACK As Byte = &H41
+    Const CMD_NAK As Byte = &H4E
 
     ''' <summary>
     ''' This counter is shared by all commands and is advanced only after an ACK. A failed or
@@ -65,10 +65,10 @@ Module modCommand
         strCmd(3) = ((nCntLen - 4) Mod 256)
 
         '' Setting Command ID 01h
-        strCmd(4) = &H1
+        strCmd(4) = TARGET_FPGA_CFG
 
         '' Setting Command Sequence 00h
-        strCmd(5) = &H0
+        strCmd(5) = CMD_CFG_FLASH_TYPE_READ
 
         '' Ethernet Packet TX.
         If SendEthernetPacket(eIndex, strCmd, nCntLen, strRcv, nRcvLen) = True Then
@@ -77,14 +77,14 @@ Module modCommand
                 ' FlashType stays 0 unless the manufacturer byte is 20h and the next byte is BAh
                 ' (giving 3) or 20h (giving 2).
                 ManufacturerID = strRcv(7)
-                FlashType = 0
+                FlashType = FLASH_TYPE_UNKNOWN
                 Select Case (ManufacturerID)
-                    Case &H20
+                    Case FLASH_M_ID_ALTERA
                         Select Case (strRcv(8))
-                            Case &HBA
-                                FlashType = 3
-                            Case &H20
-                                FlashType = 2
+                            Case FLASH_MEM_TYPE_EPCQ
+                                FlashType = FLASH_ALTERA_EPCQ
+                            Case FLASH_MEM_TYPE_EPCS
+                                FlashType = FLASH_ALTERA_EPCS
                         End Select
                 End Select
                 seqNo = incSeqNo(seqNo)
@@ -125,10 +125,10 @@ L0:
         strCmd(3) = ((nCntLen - 4) Mod 256)
 
         '' Setting Command ID 01h
-        strCmd(4) = &H1
+        strCmd(4) = TARGET_FPGA_CFG
 
         '' Setting Command Sequence 05h
-        strCmd(5) = &H5
+        strCmd(5) = CMD_CFG_FLASH_EPCQ_NVR_READ
 
         '' Ethernet Packet TX.
         If SendEthernetPacket(eIndex, strCmd, nCntLen, strRcv, nRcvLen) = True Then
@@ -173,10 +173,10 @@ L0:
         strCmd(3) = ((nCntLen - 4) Mod 256)
 
         '' Setting Command ID 01
-        strCmd(4) = &H1
+        strCmd(4) = TARGET_FPGA_CFG
 
         '' Setting Command Sequence 06
-        strCmd(5) = &H6
+        strCmd(5) = CMD_CFG_FLASH_EPCQ_NVR_WRITE
 
         '' Write MSB NVR.
         strCmd(6) = &HEF
@@ -227,10 +227,10 @@ L0:
         strCmd(3) = ((nCntLen - 4) Mod 256)
 
         '' Setting Command ID &H1
-        strCmd(4) = &H1
+        strCmd(4) = TARGET_FPGA_CFG
 
         '' Setting Command Sequence &H1
-        strCmd(5) = &H1
+        strCmd(5) = CMD_CFG_FLASH_SECTOR_ERASE
 
         '' Setting Sector No.
         strCmd(6) = CByte(sectorNo)
@@ -280,10 +280,10 @@ L0:
         strCmd(3) = ((nCntLen - 4) Mod 256)
 
         '' Setting Command ID 01
-        strCmd(4) = &H1
+        strCmd(4) = TARGET_FPGA_CFG
 
         '' Setting Command Sequence 02
-        strCmd(5) = &H2
+        strCmd(5) = CMD_CFG_FLASH_BULK_ERASE
 
         '' Ethernet Packet TX.
         If SendEthernetPacket(eIndex, strCmd, nCntLen, strRcv, nRcvLen) = True Then
@@ -332,10 +332,10 @@ L0:
         strCmd(3) = ((nCntLen - 4) Mod 256)
 
         '' Setting Command ID 01
-        strCmd(4) = &H1
+        strCmd(4) = TARGET_FPGA_CFG
 
         '' Setting Command Sequence 03
-        strCmd(5) = &H3
+        strCmd(5) = CMD_CFG_FLASH_PAGE_PROGRAM
 
         '' Setting Address MSB
 
@@ -399,10 +399,10 @@ L0:
         strCmd(3) = ((nCntLen - 4) Mod 256)
 
         '' Setting Command ID 01
-        strCmd(4) = &H1
+        strCmd(4) = TARGET_FPGA_CFG
 
         '' Setting Command Sequence 04
-        strCmd(5) = &H4
+        strCmd(5) = CMD_CFG_FLASH_PAGE_READ
 
         '' Setting Address.
         strCmd(6) = addr \ 65536
@@ -463,10 +463,10 @@ L0:
         strCmd(3) = ((nCntLen - 4) Mod 256)
 
         '' Setting Command ID 03h
-        strCmd(4) = &H3
+        strCmd(4) = TARGET_TEST
 
         '' Setting Command Sequence 00h
-        strCmd(5) = &H0
+        strCmd(5) = CMD_TEST_READ_MAIN_CPU_VERSION
 
         '' Ethernet Packet TX.
         If SendEthernetPacket(eIndex, strCmd, nCntLen, strRcv, nRcvLen) = True Then
@@ -521,10 +521,10 @@ L0:
         strCmd(3) = ((nCntLen - 4) Mod 256)
 
         '' Setting Command ID 03h
-        strCmd(4) = &H3
+        strCmd(4) = TARGET_TEST
 
         '' Setting Command Sequence 03h
-        strCmd(5) = &H3
+        strCmd(5) = CMD_TEST_READ_CPU_EEPROM_PAGE
 
         '' Setting Address High Byte.
         strCmd(6) = addr \ 256
@@ -581,10 +581,10 @@ L0:
         strCmd(3) = ((nCntLen - 4) Mod 256)
 
         '' Setting Command ID 03h
-        strCmd(4) = &H3
+        strCmd(4) = TARGET_TEST
 
         '' Setting Command Sequence 04h
-        strCmd(5) = &H4
+        strCmd(5) = CMD_TEST_WRITE_CPU_EEPROM_PAGE
 
         '' Setting address 
         addr = ptWriteData.address
@@ -644,10 +644,10 @@ L0:
         strCmd(3) = ((nCntLen - 4) Mod 256)
 
         '' CMD ID=05H
-        strCmd(4) = &H5
+        strCmd(4) = TARGET_MAIN_CPU
 
         '' CMD SEQ=00H
-        strCmd(5) = &H0
+        strCmd(5) = CMD_MAIN_CPU_FLASH_SECTOR_ERASE
         ' sectorArea is placed in the frame unchanged as a single byte.
         strCmd(6) = sectorArea
 
@@ -697,10 +697,10 @@ L0:
         strCmd(3) = ((nCntLen - 4) Mod 256)
 
         '' CMD ID=05H
-        strCmd(4) = &H5
+        strCmd(4) = TARGET_MAIN_CPU
 
         '' CMD SEQ=01H
-        strCmd(5) = &H1
+        strCmd(5) = CMD_MAIN_CPU_FLASH_PAGE_WRITE
 
         '' Setting Address MSB
         strCmd(6) = addr \ &H1000000
@@ -764,10 +764,10 @@ L0:
         strCmd(3) = ((nCntLen - 4) Mod 256)
 
         '' CMD ID=05H
-        strCmd(4) = &H5
+        strCmd(4) = TARGET_MAIN_CPU
 
         '' CMD SEQ=02H
-        strCmd(5) = &H2
+        strCmd(5) = CMD_MAIN_CPU_FLASH_PAGE_READ
 
         '' Setting Address MSB
         strCmd(6) = addr \ &H1000000
@@ -827,10 +827,10 @@ L0:
         strCmd(3) = ((nCntLen - 4) Mod 256)
 
         '' Setting Command ID=5H
-        strCmd(4) = &H5
+        strCmd(4) = TARGET_MAIN_CPU
 
         '' Setting Command sequence=5H
-        strCmd(5) = &H5
+        strCmd(5) = CMD_MAIN_CPU_REBOOT_REQUEST
 
         '' Ethernet Packet TX.
         If SendEthernetPacket(eIndex, strCmd, nCntLen, strRcv, nRcvLen) = True Then
@@ -873,10 +873,10 @@ L0:
         strCmd(3) = ((nCntLen - 4) Mod 256)
 
         '' Setting Command ID=05H
-        strCmd(4) = &H5
+        strCmd(4) = TARGET_MAIN_CPU
 
         '' Setting Command Sequence=06H
-        strCmd(5) = &H6
+        strCmd(5) = CMD_MAIN_CPU_ENTER_SELF_PROGRAM
 
         '' Ethernet Packet TX.
         If SendEthernetPacket(eIndex, strCmd, nCntLen, strRcv, nRcvLen) = True Then
@@ -920,10 +920,10 @@ L0:
         strCmd(3) = ((nCntLen - 4) Mod 256)
 
         '' Setting Command ID=05H
-        strCmd(4) = &H5
+        strCmd(4) = TARGET_MAIN_CPU
 
         '' Setting Command Sequence=07H
-        strCmd(5) = &H7
+        strCmd(5) = CMD_MAIN_CPU_BOOT_VERSION_INFO
 
         '' Ethernet Packet TX.
         If SendEthernetPacket(eIndex, strCmd, nCntLen, strRcv, nRcvLen) = True Then
@@ -972,10 +972,10 @@ L0:
         strCmd(3) = ((nCntLen - 4) Mod 256)
 
         '' Setting Command ID=05H
-        strCmd(4) = &H5
+        strCmd(4) = TARGET_MAIN_CPU
 
         '' Setting Command Sequence=08H
-        strCmd(5) = &H8
+        strCmd(5) = CMD_MAIN_CPU_GET_SUB_IP
 
         '' Ethernet Packet TX.
         If SendEthernetPacket(eIndex, strCmd, nCntLen, strRcv, nRcvLen) = True Then
