@@ -34,20 +34,20 @@ Module modBtn
             ' stored from it.
             FrmMain.MaskedTxtIp.Text = ZeroFillStrIp(FrmMain.MaskedTxtIp.Text)
         Else
-            nErrNo = 128
+            nErrNo = MSG_ERR_IPADDRESS
             GoTo L1
         End If
 
         '' -- Trim Address
 
-        SetNetworkInformation(E_NET_INDEX.MAIN_CPU, TrimStrIp(FrmMain.MaskedTxtIp.Text), 50003)
+        SetNetworkInformation(E_NET_INDEX.MAIN_CPU, TrimStrIp(FrmMain.MaskedTxtIp.Text), DEF_PORT_NUMBER_PB_01_MAIN)
 
         '' Step 1-1: Button hide
 
         ControlVisibleBtn(False, False)
 
         PutProgressBarMsg("Now TCP connecting ...")
-        ControlBarStyleProgressBar(3)
+        ControlBarStyleProgressBar(STYLE_MARQUEE)
         ControlVisibleProgressBar(True)
         ' Only the main CPU is connected at this point, on port 50003 set above. The sub-CPU
         ' addresses are not known until GetIPJob.
@@ -55,7 +55,7 @@ Module modBtn
         If bOK = False Then
             ControlVisibleBtn(True, True)
             ControlVisibleProgressBar(False)
-            nErrNo = 140
+            nErrNo = MSG_ERR_TARGET
             GoTo L1
         End If
 
@@ -65,7 +65,7 @@ Module modBtn
         If bOK = False Then
             ' The link is closed here, so L1 finds it no longer open.
             DisconnectTarget(E_NET_INDEX.MAIN_CPU)
-            nErrNo = 140
+            nErrNo = MSG_ERR_TARGET
             GoTo L1
         Else
             '' Step 1-4: Get "IP Address" from Configure File.
@@ -73,7 +73,7 @@ Module modBtn
             bOK = GetIPJob(E_NET_INDEX.MAIN_CPU, strIP)
 
             If bOK = False Then
-                nErrNo = 143
+                nErrNo = MSG_ERR_COMMUNICATION
                 GoTo L1
             End If
 
@@ -82,7 +82,7 @@ Module modBtn
             bOK = ChecktoConflictIPAddress(strIP, ResultIP_Table)
 
             If bOK = False Then
-                nErrNo = 138
+                nErrNo = MSG_ERR_IP_CONFLICT
                 GoTo L1
             End If
         End If
@@ -93,7 +93,7 @@ Module modBtn
             ' Only the first three addresses from GetIPJob are used, and fewer entries raise an
             ' index error that lands at L1. Adding 0 to 2 to SUB_CPU1 works only while the three
             ' sub-CPU members are consecutive in E_NET_INDEX.
-            SetNetworkInformation(btAct + E_NET_INDEX.SUB_CPU1, strIP(btAct), 50004)
+            SetNetworkInformation(btAct + E_NET_INDEX.SUB_CPU1, strIP(btAct), DEF_PORT_NUMBER_PB_01_SUB)
         Next
 
         '' Step 1-7: Entering Boot mode.
@@ -101,13 +101,13 @@ Module modBtn
         bOK = BootEntryJob(E_NET_INDEX.MAIN_CPU)
 
         If bOK = False Then
-            nErrNo = 141
+            nErrNo = MSG_ERR_UPDATE
             GoTo L1
         End If
 
         '' Step 1-8: Connect process. (Main CPU, Sub CPU_1, Sub CPU_2, Sub CPU_3)
 
-        SoftWait(8)  '' waiting for network setting,
+        SoftWait(WAIT_9SEC)  '' waiting for network setting,
 
         ' BootEntryJob closed the main CPU link, so all four targets are connected again after the
         ' wait. MAIN_CPU plus 0 to 3 works only while the enum lists the main CPU directly
@@ -118,7 +118,7 @@ Module modBtn
             If bOK = False Then
                 ControlVisibleBtn(True, True)
                 ControlVisibleProgressBar(False)
-                nErrNo = 140
+                nErrNo = MSG_ERR_TARGET
                 GoTo L1
             End If
         Next
@@ -127,17 +127,17 @@ Module modBtn
 
         bOK = Update_CPU(E_NET_INDEX.MAIN_CPU)
         If bOK = False Then
-            nErrNo = 141
+            nErrNo = MSG_ERR_UPDATE
             GoTo L1
         End If
 
         '' Step 1-10: Update FPGA.
 
         PutProgressBarMsg("Now preparing for FPGA Update ...")
-        ControlBarStyleProgressBar(3)
+        ControlBarStyleProgressBar(STYLE_MARQUEE)
         bOK = Update_FPGA(E_NET_INDEX.MAIN_CPU)
         If bOK = False Then
-            nErrNo = 141
+            nErrNo = MSG_ERR_UPDATE
             GoTo L1
         End If
 
@@ -147,7 +147,7 @@ Module modBtn
         For btAct = 0 To 2 Step 1
             bOK = Update_CPU(E_NET_INDEX.SUB_CPU1 + btAct)
             If bOK = False Then
-                nErrNo = 141
+                nErrNo = MSG_ERR_UPDATE
                 GoTo L1
             End If
         Next
@@ -159,14 +159,14 @@ Module modBtn
             ' L1 before the remaining devices are reset.
             bOK = RebootJob(E_NET_INDEX.MAIN_CPU + btAct)
             If bOK = False Then
-                nErrNo = 141
+                nErrNo = MSG_ERR_UPDATE
                 GoTo L1
             End If
         Next
 
         '' Step 1-13: normally done !!
 
-        Call SoftWait(2) '' waiting to prevent from displaying err msg.
+        Call SoftWait(WAIT_3SEC) '' waiting to prevent from displaying err msg.
 
         '' Label clear
 
@@ -177,7 +177,7 @@ Module modBtn
 
         '' -- Update done!!!!
 
-        SubMsg(1)
+        SubMsg(MSG_COMPLETE)
 
         '' -- Controlling of Enabling Textbox button.
 
@@ -225,7 +225,7 @@ L1:
         ControlVisibleBtn(False, False)                             '' Button hide.
         ControlVisibleProgressBar(True)                             '' ProgressBar visible.
         SetProgressBarValue(0)                                      '' initialize of ProgressBar value.
-        ControlBarStyleProgressBar(3)                               '' visible operation of the ProgressBar.
+        ControlBarStyleProgressBar(STYLE_MARQUEE)                               '' visible operation of the ProgressBar.
         PutProgressBarMsg("Entering to boot loader mode ...")       '' put a message to ProgressBar.
 
         '' Step 2: Entering boot loader mode....
@@ -261,7 +261,7 @@ L1:
         ControlVisibleBtn(False, False)                     '' Button hide.
         ControlVisibleProgressBar(True)                     '' ProgressBar visible.
         SetProgressBarValue(0)                              '' initialize of ProgressBar value.
-        ControlBarStyleProgressBar(3)                       '' visible operation of the ProgressBar.
+        ControlBarStyleProgressBar(STYLE_MARQUEE)                       '' visible operation of the ProgressBar.
         PutProgressBarMsg("Now reseting  ...")              '' put a message to ProgressBar.
 
         '' Step 2: Device Reset..

@@ -18,7 +18,7 @@ Module modTextBox
 	Public Sub InitTextBox()
 		' The default is written in the three-digit field layout that CheckIPAddress and TrimStrIp
 		' read at fixed positions.
-		PB_01_Updater_for_User.FrmMain.MaskedTxtIp.Text = "192.168.000.003"
+		PB_01_Updater_for_User.FrmMain.MaskedTxtIp.Text = STR_DEF_IP_ADDR_PB
 	End Sub
 	
 	'************************************************************************

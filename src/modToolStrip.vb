@@ -28,8 +28,8 @@ Module modToolStrip
 	'*  Note           : None.
 	'************************************************************************
 	Public Sub Tl_Gui_Version_Job()
-		' All work for the version menu item is delegated to SubMsg with argument 0.
-		SubMsg(0)
+		' All work for the version menu item is delegated to SubMsg with MSG_GUI_VERSION.
+		SubMsg(MSG_GUI_VERSION)
 	End Sub
 	
 End Module

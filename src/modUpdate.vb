@@ -19,7 +19,7 @@ Module modUpdate
         My.Application.DoEvents()
 
         'Cfg Resource File (Read)
-        If True <> modFile.ReadResource(2, strFile) Then
+        If True <> modFile.ReadResource(TYPE_FPGA, strFile) Then
             ' If the resource read fails, this returns False before any command reaches the
             ' device.
             Exit Function
@@ -50,7 +50,7 @@ Module modUpdate
         ' This is checked only after the flash type steps. For ID &H20 each write byte goes
         ' through modSub.FncChangeMsbLsb, and verification then compares the read-back against
         ' these transformed bytes, not the file bytes.
-        If &H20 = ManufacturerID Then
+        If FLASH_M_ID_ALTERA = ManufacturerID Then
             For i = 0 To UBound(tData)
                 For j = 0 To UBound(tData(i).data)
                     tData(i).data(j) = modSub.FncChangeMsbLsb(tData(i).data(j))
@@ -84,7 +84,7 @@ Module modUpdate
         End If
 
         'Verify
-        If False = verifyData(1, tData, tReadData) Then
+        If False = verifyData(VERIFY_FPGA, tData, tReadData) Then
             GoTo Exception
         End If
 
@@ -109,7 +109,7 @@ Exception:
         ' The page size is taken from the data bound the caller allocated on the last element, so
         ' element 0's data must exist before the call. Every appended page gets the same bound.
         dwDataSize = UBound(ptData(UBound(ptData)).data)
-        ptData(0).size = &H100
+        ptData(0).size = CFG_PAGE_SIZE
 
         For i = 0 To UBound(strFile)
             My.Application.DoEvents()
@@ -138,7 +138,7 @@ Exception:
                         wTemp(dwLowerAdr) = CInt("&H" & Mid$(sTemp, 10 + j * 2, 2))
                         dwLowerAdr = dwLowerAdr + 1
 
-                        If dwLowerAdr = &H100 Then
+                        If dwLowerAdr = CFG_PAGE_SIZE Then
                             'JUST : PAGE END
                             dwLowerAdr = 0
 
@@ -160,7 +160,7 @@ Exception:
                             ' previous index.
                             ReDim Preserve ptData(UBound(ptData) + 1)
                             ReDim Preserve ptData(UBound(ptData)).data(dwDataSize)
-                            ptData(UBound(ptData)).size = &H100
+                            ptData(UBound(ptData)).size = CFG_PAGE_SIZE
                         End If
 
                         dwAddr = dwAddr + 1
@@ -210,7 +210,7 @@ Exception:
         'Flash Type
         Select Case modDefine.FlashType
             ' Only flash type 3 has a register step; other types pass straight through as success.
-            Case 3
+            Case FLASH_ALTERA_EPCQ
                 '------------------------
                 'NVR(Non-Volatile Register)
                 '--------------------------
@@ -221,7 +221,7 @@ Exception:
 
                 ' The register is rewritten only when it does not already read &HEF8F, so
                 ' repeating an update skips this write.
-                If &HEF8F = wTemp Then
+                If NVR_EPCQ_X1 = wTemp Then
                     'Non Write
                     bState = True
                 Else
@@ -246,11 +246,11 @@ Exception:
         On Error GoTo Exception
 
         'Set End Sector No
-        sector_max_no = &H1F
+        sector_max_no = END_SECTOR_NUMBER_PB_01
 
         'Progress Msg
         Call modProgressBar.SetProgressBarValue(0)
-        Call modProgressBar.ControlBarStyleProgressBar(1)
+        Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
         Call modLbl.PutProgressBarMsg("FPGA Update :" & vbCrLf & "Erasing old data ...")
 
         'Command
@@ -276,7 +276,7 @@ Exception:
         On Error GoTo Exception
         'Progress Msg
         Call modProgressBar.SetProgressBarValue(0)
-        Call modProgressBar.ControlBarStyleProgressBar(1)
+        Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
         Call modLbl.PutProgressBarMsg("FPGA Update :" & vbCrLf & "Writing update data ...")
 
         'Command
@@ -300,7 +300,7 @@ Exception:
         On Error GoTo Exception
         'Progress Msg
         Call modProgressBar.SetProgressBarValue(0)
-        Call modProgressBar.ControlBarStyleProgressBar(1)
+        Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
         Call modLbl.PutProgressBarMsg("FPGA Update :" & vbCrLf & "Reading update data ...")
 
         'Command
@@ -330,12 +330,12 @@ Exception:
         Select Case eIndex
             Case modEthernet.E_NET_INDEX.MAIN_CPU
                 'Cpu Resource File (Read)
-                If True <> modFile.ReadResource(0, strFile) Then
+                If True <> modFile.ReadResource(TYPE_MAIN_CPU, strFile) Then
                     Exit Function
                 End If
             Case modEthernet.E_NET_INDEX.SUB_CPU1, modEthernet.E_NET_INDEX.SUB_CPU2, modEthernet.E_NET_INDEX.SUB_CPU3
                 'Cpu Resource File (Read)
-                If True <> modFile.ReadResource(3, strFile) Then
+                If True <> modFile.ReadResource(TYPE_SUB_CPU, strFile) Then
                     Exit Function
                 End If
         End Select
@@ -382,19 +382,19 @@ Exception:
             ' The type code only chooses the progress label: 0 is the main CPU, 1 the FPGA, and 2
             ' to 4 are SUB CPU 1 to 3.
             Case modEthernet.E_NET_INDEX.MAIN_CPU
-                If False = verifyData(0, tData, tReadData) Then
+                If False = verifyData(VERIFY_MAIN_CPU, tData, tReadData) Then
                     GoTo Exception
                 End If
             Case modEthernet.E_NET_INDEX.SUB_CPU1
-                If False = verifyData(2, tData, tReadData) Then
+                If False = verifyData(VERIFY_SUB_CPU1, tData, tReadData) Then
                     GoTo Exception
                 End If
             Case modEthernet.E_NET_INDEX.SUB_CPU2
-                If False = verifyData(3, tData, tReadData) Then
+                If False = verifyData(VERIFY_SUB_CPU2, tData, tReadData) Then
                     GoTo Exception
                 End If
             Case modEthernet.E_NET_INDEX.SUB_CPU3
-                If False = verifyData(4, tData, tReadData) Then
+                If False = verifyData(VERIFY_SUB_CPU3, tData, tReadData) Then
                     GoTo Exception
                 End If
         End Select
@@ -417,7 +417,7 @@ Exception:
         On Error GoTo Exception
 
         dwDataSize = UBound(ptData(UBound(ptData)).data)
-        ptData(0).size = &H400
+        ptData(0).size = MAIN_CPU_PAGE_SIZE
 
         For i = 0 To UBound(strFile)
             'One Line Data
@@ -437,7 +437,7 @@ Exception:
                     ' Only records whose start address lies in &H20000 to &HFFFFF are copied, and
                     ' a record starting inside that window is copied whole. Records outside it
                     ' never reach a page.
-                    If dwUpperAdr * &H10000 + dwAddr >= &H20000 And dwUpperAdr * &H10000 + dwAddr <= &HFFFFF Then
+                    If dwUpperAdr * &H10000 + dwAddr >= APL_START_ADDRESS_PB_01 And dwUpperAdr * &H10000 + dwAddr <= APL_END_ADDRESS_PB_01 Then
                         ' This is the offset within the 1024-byte page. A record that crosses a
                         ' page end rolls over at &H400 below.
                         dwLowerAdr = CInt("&H" & Mid$(sTemp, 4, 4)) And &H3FF
@@ -445,7 +445,7 @@ Exception:
                             wTemp(dwLowerAdr) = CInt("&H" & Mid$(sTemp, 10 + j * 2, 2))
                             dwLowerAdr = dwLowerAdr + 1
 
-                            If dwLowerAdr = &H400 Then
+                            If dwLowerAdr = MAIN_CPU_PAGE_SIZE Then
                                 'JUST : PAGE END
                                 dwLowerAdr = 0
 
@@ -463,7 +463,7 @@ Exception:
                                 ReDim Preserve ptData(UBound(ptData) + 1)
                                 ReDim Preserve ptData(UBound(ptData)).data(dwDataSize)
 
-                                ptData(UBound(ptData)).size = &H400
+                                ptData(UBound(ptData)).size = MAIN_CPU_PAGE_SIZE
                             End If
 
                             dwAddr = dwAddr + 1
@@ -497,11 +497,11 @@ Exception:
 
         ' This erases sectors &H20 through &HFF, 224 in all; sectors below &H20 are never erased
         ' here.
-        sector_start_no = &H20
-        sector_end_no = &HFF
+        sector_start_no = START_SECTOR_AREA_PB_01
+        sector_end_no = END_SECTOR_AREA_PB_01
 
         Call modProgressBar.SetProgressBarValue(0)
-        Call modProgressBar.ControlBarStyleProgressBar(1)
+        Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
         Select Case eIndex
             Case modEthernet.E_NET_INDEX.MAIN_CPU
                 Call modLbl.PutProgressBarMsg("MAIN CPU Update :" & vbCrLf & "Erasing old data ...")
@@ -532,7 +532,7 @@ Exception:
         On Error GoTo Exception
         'Progress Msg
         Call modProgressBar.SetProgressBarValue(0)
-        Call modProgressBar.ControlBarStyleProgressBar(1)
+        Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
         Select Case eIndex
             Case modEthernet.E_NET_INDEX.MAIN_CPU
                 Call modLbl.PutProgressBarMsg("MAIN CPU Update :" & vbCrLf & "Writing update data ...")
@@ -560,7 +560,7 @@ Exception:
         On Error GoTo Exception
         'Progress Msg
         Call modProgressBar.SetProgressBarValue(0)
-        Call modProgressBar.ControlBarStyleProgressBar(1)
+        Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
         Select Case eIndex
             Case modEthernet.E_NET_INDEX.MAIN_CPU
                 Call modLbl.PutProgressBarMsg("MAIN CPU Update :" & vbCrLf & "Reading update data ...")
@@ -594,18 +594,18 @@ Exception:
         str = ""
         On Error GoTo Exception
         Select Case type
-            Case 0
+            Case VERIFY_MAIN_CPU
                 str = "MAIN CPU Update :"
-            Case 1
+            Case VERIFY_FPGA
                 str = "FPGA Update :"
-            Case 2, 3, 4
+            Case VERIFY_SUB_CPU1, VERIFY_SUB_CPU2, VERIFY_SUB_CPU3
                 str = "SUB CPU" & CStr(type - 1) & " Update :"
             Case Else
 
         End Select
 
         Call modProgressBar.SetProgressBarValue(0)
-        Call modProgressBar.ControlBarStyleProgressBar(1)
+        Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
         Call modLbl.PutProgressBarMsg(str & vbCrLf & "Verifying update data ...")
 
         For i = 0 To UBound(tWriteData)
