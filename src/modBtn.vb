@@ -46,7 +46,7 @@ Module modBtn
 
         ControlVisibleBtn(False, False)
 
-        PutProgressBarMsg("Now TCP connecting ...")
+        PutProgressBarMsg(UPDATE_MSG_TCP_CONECT)
         ControlBarStyleProgressBar(STYLE_MARQUEE)
         ControlVisibleProgressBar(True)
         ' Only the main CPU is connected at this point, on port 50003 set above. The sub-CPU
@@ -133,7 +133,7 @@ Module modBtn
 
         '' Step 1-10: Update FPGA.
 
-        PutProgressBarMsg("Now preparing for FPGA Update ...")
+        PutProgressBarMsg(UPDATE_MSG_PREPARE_FPGA)
         ControlBarStyleProgressBar(STYLE_MARQUEE)
         bOK = Update_FPGA(E_NET_INDEX.MAIN_CPU)
         If bOK = False Then
@@ -225,8 +225,8 @@ L1:
         ControlVisibleBtn(False, False)                             '' Button hide.
         ControlVisibleProgressBar(True)                             '' ProgressBar visible.
         SetProgressBarValue(0)                                      '' initialize of ProgressBar value.
-        ControlBarStyleProgressBar(STYLE_MARQUEE)                               '' visible operation of the ProgressBar.
-        PutProgressBarMsg("Entering to boot loader mode ...")       '' put a message to ProgressBar.
+        ControlBarStyleProgressBar(STYLE_MARQUEE)                   '' visible operation of the ProgressBar.
+        PutProgressBarMsg(UPDATE_MSG_ENTER_BOOT)                    '' put a message to ProgressBar.
 
         '' Step 2: Entering boot loader mode....
 
@@ -261,8 +261,8 @@ L1:
         ControlVisibleBtn(False, False)                     '' Button hide.
         ControlVisibleProgressBar(True)                     '' ProgressBar visible.
         SetProgressBarValue(0)                              '' initialize of ProgressBar value.
-        ControlBarStyleProgressBar(STYLE_MARQUEE)                       '' visible operation of the ProgressBar.
-        PutProgressBarMsg("Now reseting  ...")              '' put a message to ProgressBar.
+        ControlBarStyleProgressBar(STYLE_MARQUEE)           '' visible operation of the ProgressBar.
+        PutProgressBarMsg(UPDATE_MSG_RESET)                 '' put a message to ProgressBar.
 
         '' Step 2: Device Reset..
 

@@ -251,7 +251,7 @@ Exception:
         'Progress Msg
         Call modProgressBar.SetProgressBarValue(0)
         Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
-        Call modLbl.PutProgressBarMsg("FPGA Update :" & vbCrLf & "Erasing old data ...")
+        Call modLbl.PutProgressBarMsg(UPDATE_MSG_TYPE_FPGA & vbCrLf & UPDATE_MSG_ERASE)
 
         'Command
         For i = 0 To sector_max_no
@@ -277,7 +277,7 @@ Exception:
         'Progress Msg
         Call modProgressBar.SetProgressBarValue(0)
         Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
-        Call modLbl.PutProgressBarMsg("FPGA Update :" & vbCrLf & "Writing update data ...")
+        Call modLbl.PutProgressBarMsg(UPDATE_MSG_TYPE_FPGA & vbCrLf & UPDATE_MSG_WRITE)
 
         'Command
         For i = 0 To UBound(tWriteData)
@@ -301,7 +301,7 @@ Exception:
         'Progress Msg
         Call modProgressBar.SetProgressBarValue(0)
         Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
-        Call modLbl.PutProgressBarMsg("FPGA Update :" & vbCrLf & "Reading update data ...")
+        Call modLbl.PutProgressBarMsg(UPDATE_MSG_TYPE_FPGA & vbCrLf & UPDATE_MSG_READ)
 
         'Command
         For i = 0 To UBound(ptReadData)
@@ -504,9 +504,9 @@ Exception:
         Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
         Select Case eIndex
             Case modEthernet.E_NET_INDEX.MAIN_CPU
-                Call modLbl.PutProgressBarMsg("MAIN CPU Update :" & vbCrLf & "Erasing old data ...")
+                Call modLbl.PutProgressBarMsg(UPDATE_MSG_TYPE_MAIN_CPU & vbCrLf & UPDATE_MSG_ERASE)
             Case modEthernet.E_NET_INDEX.SUB_CPU1, modEthernet.E_NET_INDEX.SUB_CPU2, modEthernet.E_NET_INDEX.SUB_CPU3
-                Call modLbl.PutProgressBarMsg("SUB CPU" & eIndex & " Update :" & vbCrLf & "Erasing old data ...")
+                Call modLbl.PutProgressBarMsg(UPDATE_MSG_TYPE_SUB_CPU_1 & eIndex & UPDATE_MSG_TYPE_SUB_CPU_2 & vbCrLf & UPDATE_MSG_ERASE)
             Case Else
 
         End Select
@@ -535,9 +535,9 @@ Exception:
         Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
         Select Case eIndex
             Case modEthernet.E_NET_INDEX.MAIN_CPU
-                Call modLbl.PutProgressBarMsg("MAIN CPU Update :" & vbCrLf & "Writing update data ...")
+                Call modLbl.PutProgressBarMsg(UPDATE_MSG_TYPE_MAIN_CPU & vbCrLf & UPDATE_MSG_WRITE)
             Case modEthernet.E_NET_INDEX.SUB_CPU1, modEthernet.E_NET_INDEX.SUB_CPU2, modEthernet.E_NET_INDEX.SUB_CPU3
-                Call modLbl.PutProgressBarMsg("SUB CPU" & eIndex & " Update :" & vbCrLf & "Writing update data ...")
+                Call modLbl.PutProgressBarMsg(UPDATE_MSG_TYPE_SUB_CPU_1 & eIndex & UPDATE_MSG_TYPE_SUB_CPU_2 & vbCrLf & UPDATE_MSG_WRITE)
         End Select
 
         'Command
@@ -563,9 +563,9 @@ Exception:
         Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
         Select Case eIndex
             Case modEthernet.E_NET_INDEX.MAIN_CPU
-                Call modLbl.PutProgressBarMsg("MAIN CPU Update :" & vbCrLf & "Reading update data ...")
+                Call modLbl.PutProgressBarMsg(UPDATE_MSG_TYPE_MAIN_CPU & vbCrLf & UPDATE_MSG_READ)
             Case modEthernet.E_NET_INDEX.SUB_CPU1, modEthernet.E_NET_INDEX.SUB_CPU2, modEthernet.E_NET_INDEX.SUB_CPU3
-                Call modLbl.PutProgressBarMsg("SUB CPU" & eIndex & " Update :" & vbCrLf & "Reading update data ...")
+                Call modLbl.PutProgressBarMsg(UPDATE_MSG_TYPE_SUB_CPU_1 & eIndex & UPDATE_MSG_TYPE_SUB_CPU_2 & vbCrLf & UPDATE_MSG_READ)
         End Select
 
         'Command
@@ -595,18 +595,18 @@ Exception:
         On Error GoTo Exception
         Select Case type
             Case VERIFY_MAIN_CPU
-                str = "MAIN CPU Update :"
+                str = UPDATE_MSG_TYPE_MAIN_CPU
             Case VERIFY_FPGA
-                str = "FPGA Update :"
+                str = UPDATE_MSG_TYPE_FPGA
             Case VERIFY_SUB_CPU1, VERIFY_SUB_CPU2, VERIFY_SUB_CPU3
-                str = "SUB CPU" & CStr(type - 1) & " Update :"
+                str = UPDATE_MSG_TYPE_SUB_CPU_1 & CStr(type - 1) & UPDATE_MSG_TYPE_SUB_CPU_2
             Case Else
 
         End Select
 
         Call modProgressBar.SetProgressBarValue(0)
         Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
-        Call modLbl.PutProgressBarMsg(str & vbCrLf & "Verifying update data ...")
+        Call modLbl.PutProgressBarMsg(str & vbCrLf & UPDATE_MSG_VERIFY)
 
         For i = 0 To UBound(tWriteData)
             My.Application.DoEvents()
