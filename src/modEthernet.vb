@@ -30,7 +30,7 @@ Module modEthernet
     End Enum
 
     Public Structure T_NETWORK_INFO
-        Dim localIPAddress As System.Net.IPAddress
+        Dim destIPAddress As System.Net.IPAddress
         Dim destPortNo As Integer
         Dim objNetStream As NetworkStream
         Dim objTcpClient As TcpClient
@@ -51,7 +51,7 @@ Module modEthernet
         Dim cnt As Integer
         Dim objPing As New Ping()
         Dim ret As PingReply
-        Dim Addr As IPAddress = tNetworkInfo(eIndex).localIPAddress
+        Dim Addr As IPAddress = tNetworkInfo(eIndex).destIPAddress
         Dim PortNo As Integer = tNetworkInfo(eIndex).destPortNo
 
         If tNetworkInfo(eIndex).objTcpClient IsNot Nothing Then tNetworkInfo(eIndex).objTcpClient.Close()
@@ -145,7 +145,7 @@ exitP:
         ' The caller must allocate pRcvData with room for 4 + length bytes, since reads write
         ' straight into it. If it is too small, Read throws and the call returns False. On
         ' success, pRcvSize = 4 + length.
-        Dim funcCode As Integer
+        Dim dataLength As Integer
         Dim lpCommBuffer(2048) As Byte
         Dim opRet As Integer
         Dim state As Integer = 0
@@ -175,7 +175,7 @@ exitP:
                                 If (recvSize = GET_RCV_SIZE) Then
                                     ' Example: header 00 00 01 04 gives 0x0104 = 260 bytes to
                                     ' follow, so pRcvSize is 264.
-                                    funcCode = pRcvData(2) * &H100 + pRcvData(3)       'MSB First
+                                    dataLength = pRcvData(2) * &H100 + pRcvData(3)       'MSB First
                                     recvSize = 0
                                     state = 1
                                 End If
@@ -183,11 +183,11 @@ exitP:
                                 ' Loops until the full length has arrived, because a stream Read
                                 ' can return fewer bytes than requested. A Read of 0 bytes means
                                 ' the peer closed the link.
-                                opRet = .Read(pRcvData, GET_RCV_SIZE + recvSize, funcCode - recvSize)
+                                opRet = .Read(pRcvData, GET_RCV_SIZE + recvSize, dataLength - recvSize)
 
                                 recvSize = recvSize + opRet
-                                If (recvSize = funcCode) Then
-                                    pRcvSize = GET_RCV_SIZE + funcCode
+                                If (recvSize = dataLength) Then
+                                    pRcvSize = GET_RCV_SIZE + dataLength
                                     GoTo Exit_loop
                                 ElseIf (opRet = 0) Then
                                     GoTo exitP
@@ -217,16 +217,16 @@ exitP:
     Public Function ChecktoConflictIPAddress(ByVal strSubIp() As String, ByRef resultIP() As String) As Boolean
         On Error GoTo exitP
 
-        Dim isConflict As Boolean = True
+        Dim noConflict As Boolean = True
         Dim i As Integer
         Dim j As Integer
-        Dim ipDest() As IPAddress = Nothing
+        Dim ipLocal() As IPAddress = Nothing
         Dim networkIP() As IPAddress = Nothing
         Dim totalIP() As IPAddress = Nothing
         Dim iCou As Integer = 0
         Dim netCou As Integer
 
-        netCou = GetNetworkInterface(ipDest)
+        netCou = GetNetworkInterface(ipLocal)
 
         ReDim networkIP(UBound(strSubIp))
 
@@ -237,17 +237,17 @@ exitP:
         ' Example: 2 local addresses and 3 sub IPs give 2 + 1 + 3 = 6 entries.
         Dim ipMax As Integer = netCou + 1 + networkIP.Length
         ReDim totalIP(ipMax - 1)
-        totalIP(iCou) = tNetworkInfo(0).localIPAddress
+        totalIP(iCou) = tNetworkInfo(0).destIPAddress
         iCou = iCou + 1
         For i = 0 To UBound(networkIP)
             totalIP(iCou + i) = networkIP(i)
         Next i
         ' After the loop, i equals networkIP.Length, so iCou moves past the sub IPs.
         iCou = iCou + i
-        ' With no active IPv4 interface, ipDest stays Nothing and UBound raises. The function then
+        ' With no active IPv4 interface, ipLocal stays Nothing and UBound raises. The function then
         ' returns False.
-        For i = 0 To UBound(ipDest)
-            totalIP(iCou + i) = ipDest(i)
+        For i = 0 To UBound(ipLocal)
+            totalIP(iCou + i) = ipLocal(i)
         Next i
 
         ' Every pair is compared once, and IPAddress.Equals compares values. The first match stops
@@ -255,11 +255,11 @@ exitP:
         For i = 0 To UBound(totalIP) - 1
             For j = i To UBound(totalIP) - 1
                 If (Object.Equals(totalIP(i), totalIP(j + 1)) = True) Then
-                    isConflict = False
+                    noConflict = False
                     Exit For
                 End If
             Next j
-            If (isConflict = False) Then
+            If (noConflict = False) Then
                 Exit For
             End If
         Next i
@@ -269,14 +269,14 @@ exitP:
             resultIP(i) = totalIP(i).ToString
         Next
 
-        ChecktoConflictIPAddress = isConflict
+        ChecktoConflictIPAddress = noConflict
         Exit Function
 
 exitP:
         Return (False)
     End Function
     Public Sub SetNetworkInformation(ByVal index As E_NET_INDEX, ByVal strIP As String, ByVal intPort As Integer)
-        tNetworkInfo(index).localIPAddress = System.Net.IPAddress.Parse(strIP)
+        tNetworkInfo(index).destIPAddress = System.Net.IPAddress.Parse(strIP)
         tNetworkInfo(index).destPortNo = intPort
     End Sub
     ''' <summary>
