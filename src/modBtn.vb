@@ -13,8 +13,6 @@ Module modBtn
         Dim strIP() As String       '' Separate number of IP address
         Dim bOK As Boolean
 
-        Dim BUF_LEN As Integer = 255
-
         ' Runtime errors also land at L1. nErrNo then holds whatever was last set, or 0 if nothing
         ' was set.
         On Error GoTo L1

@@ -987,7 +987,7 @@ L0:
                 ' at index 8, so a count of 3 uses bytes 8 to 19. A count of 0 makes the array
                 ' empty and skips the loop.
                 For idx = 0 To UBound(pSubIP)
-                    pSubIP(idx) = CInt(strRcv(8 + (idx * 4))) & "." & CInt(strRcv(8 + (idx * 4 + 1))) & "." & CInt(strRcv(8 + (idx * 4 + 2))) & "." & CInt(strRcv(8 + (idx * 4 + 3)))
+                    pSubIP(idx) = strRcv(8 + (idx * 4)) & "." & strRcv(8 + (idx * 4 + 1)) & "." & strRcv(8 + (idx * 4 + 2)) & "." & strRcv(8 + (idx * 4 + 3))
                 Next idx
 
                 seqNo = incSeqNo(seqNo)

@@ -288,8 +288,6 @@ exitP:
 
         Dim count As Integer
 
-        Dim addressList() As Byte               ' Get My IP address
-
         Dim objNic As System.Net.NetworkInformation.NetworkInterface
         Dim nics As System.Net.NetworkInformation.NetworkInterface() _
                     = System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces()
@@ -308,8 +306,6 @@ exitP:
                 If Not properties Is Nothing Then
                     For Each ad In properties.UnicastAddresses
                         If ad.Address.AddressFamily = System.Net.Sockets.AddressFamily.InterNetwork Then
-
-                            addressList = ad.Address.GetAddressBytes()
 
                             If (pIP Is Nothing) = True Then
                                 ReDim pIP(0)
